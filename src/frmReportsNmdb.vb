@@ -60,7 +60,7 @@ Public Class frmReportsNmdb
             While Reader.Read()
                 tmpString = Reader.Item("ReportText")
                 'Set array dimensions
-                ReDim Preserve arrRptList(i + 1)
+                ReDim Preserve arrRptList(i)
                 arrRptList.SetValue(tmpString, i)
                 tmpString = ""
                 i = i + 1
@@ -83,7 +83,7 @@ Public Class frmReportsNmdb
         Me.cmbReportName.DataSource = arrRptList
     End Sub
 
-    Private Sub btnBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowse.Click
         'Open file dilaog box to select the destination *.mdb file
         Dim fileDialog As New OpenFileDialog
 
