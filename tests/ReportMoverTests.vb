@@ -181,9 +181,11 @@ Public Class ReportMoverTests
     Public Sub ProcessWithoutDestinationAsksForDatabaseName()
         Dim reports As frmReportsNmdb = Connect()
         reports.cmbReportName.SelectedItem = "Sales"
+        Dim before As String = Dump(Source)
         Assert.Equal({"Please provide a database name."}, CloseModals(Sub() reports.btnProcess.PerformClick()))
         reports.dbMDB.Checked = True
         Assert.Equal({"Please provide a database name."}, CloseModals(Sub() reports.btnProcess.PerformClick()))
+        Assert.Equal(before, Dump(Source))
     End Sub
 
     <Fact>
