@@ -41,7 +41,8 @@ Public Module SqlServerStandIn
                 Do
                     header = input.ReadBytes(8)
                     If header.Length < 8 Then Exit Try
-                    message.Write(input.ReadBytes(header(2) * 256 + header(3) - 8), 0, header(2) * 256 + header(3) - 8)
+                    Dim body As Byte() = input.ReadBytes(header(2) * 256 + header(3) - 8)
+                    message.Write(body, 0, body.Length)
                 Loop Until (header(1) And 1) = 1
                 Dim data As Byte() = message.ToArray()
                 Dim reply As New BinaryWriter(New MemoryStream)
