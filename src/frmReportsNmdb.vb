@@ -146,7 +146,12 @@ Public Class frmReportsNmdb
 
             Dim l_dsData As DataSet
             l_dsData = New DataSet
-            l_dsData = GetDataSet(Stmt)
+            Try
+                l_dsData = GetDataSet(Stmt)
+            Catch ex As Exception
+                MsgBox("Error occured! Please exit and retry" + vbCrLf + ex.Message)
+                Exit Sub
+            End Try
 
             Stmt = ""
 
@@ -418,7 +423,7 @@ Public Class frmReportsNmdb
                         dtTmp = Date.Parse(strOut)
                         ' The value is wrapped in # delimiters, which is the Access date literal
                         ' form.
-                        FixSQLField = String.Format("#{0}#", dtTmp.ToString("yyyy-MM-dd HH:mm:ss"))
+                        FixSQLField = String.Format("#{0}#", dtTmp.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture))
                     Else
                         FixSQLField = "NULL"
                     End If
@@ -428,9 +433,9 @@ Public Class frmReportsNmdb
                 If IsDBNull(dr(drcol.ColumnName)) Then
                     FixSQLField = "NULL"
                 Else
-                    ' Numbers and other types go in unquoted, as ToString renders them in the
-                    ' current culture.
-                    FixSQLField = dr(drcol.ColumnName).ToString
+                    ' Numbers and other types go in unquoted, rendered in the invariant culture so
+                    ' a decimal point is always a point.
+                    FixSQLField = Convert.ToString(dr(drcol.ColumnName), Globalization.CultureInfo.InvariantCulture)
                 End If
 
         End Select
@@ -485,10 +490,12 @@ Public Class frmReportsNmdb
         Dim ds As New DataSet
 
         Try
-            ' Errors from Fill are ignored. Callers then get a DataSet with no rows and cannot
-            ' tell it apart from an empty result.
+            ' Errors from Fill go to the caller, so a failed read is not taken for an empty result.
             sqlDa.Fill(ds)
         Catch ex As Exception
+            Throw
+        Finally
+            sqlcns.Close()
         End Try
 
         Return ds

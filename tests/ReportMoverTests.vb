@@ -83,11 +83,11 @@ Public Class ReportMoverTests
     End Function
 
     ''' <summary>Fills in the connection screen and clicks its button; returns the report screen it opens.</summary>
-    Shared Function Connect(ByVal password As String, ByRef messages As List(Of String)) As frmReportsNmdb
+    Shared Function Connect(ByVal password As String, ByRef messages As List(Of String), Optional ByVal database As String = "Source") As frmReportsNmdb
         Dim screen As New frmConnect
         screen.Show()
         screen.txtServer.Text = Server
-        screen.txtDBName.Text = "Source"
+        screen.txtDBName.Text = database
         screen.txtUserId.Text = "sa"
         screen.txtPassword.Text = password
         messages = CloseModals(Sub() screen.btnConnect.PerformClick())
@@ -104,6 +104,8 @@ Public Class ReportMoverTests
 
     <Fact>
     Public Sub InsertForOneRowWritesEachValueByItsType()
+        Dim culture As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
+        Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
         Dim table As New DataTable("RefReports")
         table.Columns.Add("On", GetType(Boolean))
         table.Columns.Add("Off", GetType(Boolean))
@@ -111,9 +113,12 @@ Public Class ReportMoverTests
         table.Columns.Add("Stamp", GetType(Date))
         table.Columns.Add("Note", GetType(String))
         table.Columns.Add("Amount", GetType(Integer))
-        Dim row As DataRow = table.Rows.Add(True, False, "it's", New Date(2024, 3, 5, 14, 7, 9), DBNull.Value, 42)
-        Assert.Equal("INSERT INTO [RefReports] ([On], [Off], [Name], [Stamp], [Note], [Amount]) " & vbTab &
-                     " VALUES (1, 0, 'it''s', #2024-03-05 14:07:09#, NULL, 42) ", New frmReportsNmdb().GetInsertsStmt(table, row))
+        table.Columns.Add("Price", GetType(Decimal))
+        Dim row As DataRow = table.Rows.Add(True, False, "it's", New Date(2024, 3, 5, 14, 7, 9), DBNull.Value, 42, 1.5D)
+        Dim insert As String = New frmReportsNmdb().GetInsertsStmt(table, row)
+        Thread.CurrentThread.CurrentCulture = culture
+        Assert.Equal("INSERT INTO [RefReports] ([On], [Off], [Name], [Stamp], [Note], [Amount], [Price]) " & vbTab &
+                     " VALUES (1, 0, 'it''s', #2024-03-05 14:07:09#, NULL, 42, 1.5) ", insert)
     End Sub
 
     <Fact>
@@ -175,6 +180,18 @@ Public Class ReportMoverTests
             "RefReports_Data: 1, sales a", "RefReports_Data: 1, sales b", "RefReports_Data: 9, other",
             "RefReports_Filters: Other, other", "RefReports_Filters: Sales, region",
             "RefReports_Sorts: Other, other", "RefReports_Sorts: Sales, date"}), Dump(target))
+    End Sub
+
+    <Fact>
+    Public Sub ProcessWhenSourceQueryFailsShowsErrorAndKeepsTargetRows()
+        MakeDatabase("NoFilters.db", "insert into RefReports values (1, 'Sales'); drop table RefReports_Filters;")
+        Dim target As String = MakeDatabase("Kept.db", "insert into RefReports_Filters values ('Sales', 'old');")
+        Dim messages As List(Of String) = Nothing
+        Dim reports As frmReportsNmdb = Connect("secret", messages, "NoFilters")
+        reports.cmbReportName.SelectedItem = "Sales"
+        reports.txtDB.Text = "Kept"
+        Assert.StartsWith("Error occured!", CloseModals(Sub() reports.btnProcess.PerformClick()).Single)
+        Assert.Equal("RefReports: 1, Sales" & vbLf & "RefReports_Filters: Sales, old", Dump(target))
     End Sub
 
     <Fact>
