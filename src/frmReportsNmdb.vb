@@ -492,8 +492,6 @@ Public Class frmReportsNmdb
         Try
             ' Errors from Fill go to the caller, so a failed read is not taken for an empty result.
             sqlDa.Fill(ds)
-        Catch ex As Exception
-            Throw
         Finally
             sqlcns.Close()
         End Try
