@@ -338,40 +338,39 @@ Public Class frmReportsNmdb
     End Sub
 
     ''' <summary>
-    ''' Builds one INSERT for a row. sVals collects the bracketed column names and sColumns the
-    ''' literal values. With columns ReportSource and ReportText and values 5 and Sales, the output
-    ''' is "INSERT INTO [RefReports] ([ReportSource], [ReportText]) &lt;tab&gt; VALUES (5, 'Sales')
-    ''' ".
+    ''' Builds one INSERT for a row. With columns ReportSource and ReportText and values 5 and
+    ''' Sales, the output is "INSERT INTO [RefReports] ([ReportSource], [ReportText]) &lt;tab&gt;
+    ''' VALUES (5, 'Sales') ".
     ''' </summary>
     Public Function GetInsertsStmt(ByVal dtTable As DataTable, ByVal drow As DataRow) As String
         
         'Create Insert Statment to be executed
         Dim col As DataColumn
-        Dim sVals As System.Text.StringBuilder
         Dim sColumns As System.Text.StringBuilder
+        Dim sVals As System.Text.StringBuilder
         Dim sInsert As System.Text.StringBuilder
         Dim tempstr As String
 
         Dim strTableName As String = dtTable.TableName
-        sVals = New System.Text.StringBuilder(String.Empty)
         sColumns = New System.Text.StringBuilder(String.Empty)
+        sVals = New System.Text.StringBuilder(String.Empty)
         sInsert = New System.Text.StringBuilder(String.Empty)
 
         For Each col In dtTable.Columns
-            If sVals.ToString <> String.Empty Then
-                sVals.Append(", ")
-            End If
-            sVals.Append("[" & col.ColumnName & "]")
             If sColumns.ToString <> String.Empty Then
                 sColumns.Append(", ")
             End If
-            sColumns.Append(Me.FixSQLField(col, drow))
+            sColumns.Append("[" & col.ColumnName & "]")
+            If sVals.ToString <> String.Empty Then
+                sVals.Append(", ")
+            End If
+            sVals.Append(Me.FixSQLField(col, drow))
         Next
 
-        tempstr = String.Format("INSERT INTO [{0}] ({1}) ", strTableName, sVals.ToString)
+        tempstr = String.Format("INSERT INTO [{0}] ({1}) ", strTableName, sColumns.ToString)
         sInsert.Append(tempstr)
         sInsert.Append(vbTab)
-        tempstr = String.Format(" VALUES ({0}) ", sColumns.ToString)
+        tempstr = String.Format(" VALUES ({0}) ", sVals.ToString)
         sInsert.Append(tempstr)
 
         Return sInsert.ToString
